@@ -376,7 +376,7 @@ Namespace Model.Domain
                                                                         ";Password=" & DatabaseSettings.GetDatabaseSetting().Password & _
                                                                         ";Connection Timeout=10000" + _
                                                                         ";MultipleActiveResultSets=False"
-                Dim connection As New Data.SqlClient.SqlConnection(connectionString)
+                Dim connection As New SqlConnection(connectionString)
                 Dim command As New SqlCommand()
 
                 command.CommandTimeout = 10000

@@ -31,10 +31,13 @@ Public Class Restore
 #Region " Construction "
 
     Sub New(ByVal pIFTPSettings As IFTPSettings, ByVal piRestore As PresentationModel.Interfaces.Backup.IRestore)
+        Me.New(piRestore)
         mFTPSettings = pIFTPSettings
+        mFTPClient = New Utilities.FTP.FTPclient(pIFTPSettings)
     End Sub
     Sub New(ByVal pIFTPSettings As IFTPSettings)
         mFTPSettings = pIFTPSettings
+        mFTPClient = New Utilities.FTP.FTPclient(pIFTPSettings)
     End Sub
     Sub New(ByVal piRestore As PresentationModel.Interfaces.Backup.IRestore)
         RestorePath = piRestore.RestorePath
@@ -45,11 +48,12 @@ Public Class Restore
 
     Public Function ListStringDirectory(ByVal dirpath As String) As List(Of String)
         mSFTPClient = New Utilities.SFTP.SFTPclient(mFTPSettings)
-        Return mSFTPClient.SFtpListStringDirectory(dirpath, Protocol.Sftp)
+        Return mSFTPClient.SFtpListStringDirectory(dirpath, WinSCP.Protocol.Sftp)
     End Function
 
     Public Sub Download(ByVal dirpath As String)
         mSFTPClient = New Utilities.SFTP.SFTPclient(mFTPSettings)
+        mSFTPClient.Download(dirpath, RestorePath)
     End Sub
 
     Public Function FetchFileList(RemotePath As String) As List(Of String)

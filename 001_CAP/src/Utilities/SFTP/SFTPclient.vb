@@ -247,7 +247,7 @@ Public Class SFTPclient
                 Dim files = session.ListDirectory("/" & remotePath).Files.Where(Function([file]) Not [file].IsDirectory).OrderBy(Function([file]) [file].Name)
                 While files.Count > 30
                     Dim oldestfile As RemoteFileInfo = files.ElementAtOrDefault(0)
-                    session.RemoveFiles("\" & remotePath & "\" & oldestfile.Name)
+                    session.RemoveFiles("/" & remotePath & "/" & oldestfile.Name)
                     Dim config As Configuration.BackupSettings = Configuration.BackupSettings.Load()
                     Dim onsiteFilename As String = config.OnSiteDirectory & "\" & oldestfile.Name
                     If IO.File.Exists(onsiteFilename) Then

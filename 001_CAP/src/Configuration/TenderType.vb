@@ -1,0 +1,4 @@
+Namespace Configuration
+    Public Class TenderType
+    End Class
+End Namespace

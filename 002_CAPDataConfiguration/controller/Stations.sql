@@ -1,0 +1,3 @@
+CREATE TABLE Stations (
+    StationNumber INT NOT NULL PRIMARY KEY
+);
