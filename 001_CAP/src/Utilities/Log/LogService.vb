@@ -8,7 +8,7 @@ Namespace Utilities.Log
         ''' Writes one line to the writer; callers open it with File.AppendText(logFilename).
         ''' </summary>
         Public Shared Sub Log(ByVal logMessage As String, ByVal at As String, ByVal writer As TextWriter)
-            writer.WriteLine(logMessage & at)
+            writer.WriteLine(logMessage.Trim() & " " & at)
         End Sub
     End Class
 End Namespace
