@@ -18,16 +18,16 @@ Public Class frmCAPDataConfiguration
         Dim LoadDatabaseSettings As New LoadDatabaseSettings(Me)
         Dim SQLDS As DataTable
         Try
-            ' Network discovery blocks until it finishes, so the form opens only after the search, and
-            ' servers that do not answer in time are missing from the list.
-            SQLDS = Sql.SqlDataSourceEnumerator.Instance.GetDataSources
-            For Each row In SQLDS.Rows
-                ' Only named instances are listed; default instances have no instance name and must be
-                ' typed into the box.
-                If Not row("InstanceName") Is DBNull.Value Then
-                    cmbServerName.Items.Add(row("ServerName") & "\" & row("InstanceName"))
-                End If
-            Next row
+        ' Network discovery blocks until it finishes, so the form opens only after the search, and
+        ' servers that do not answer in time are missing from the list.
+        SQLDS = Sql.SqlDataSourceEnumerator.Instance.GetDataSources
+        For Each row In SQLDS.Rows
+            ' Only named instances are listed; default instances have no instance name and must be
+            ' typed into the box.
+            If Not row("InstanceName") Is DBNull.Value Then
+                cmbServerName.Items.Add(row("ServerName") & "\" & row("InstanceName"))
+            End If
+        Next row
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
