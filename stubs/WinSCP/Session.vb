@@ -1,5 +1,6 @@
 ' Stand-in for the WinSCP .NET assembly's Session: it hands SFTP on to SSH.NET and FTP on to FluentFTP.
-' A remote target ending in "/" is a folder, and the file keeps its name there.
+' A remote target ending in "/" is a folder, and the file keeps its name there; a local path may
+' separate its folders with "\" as on Windows.
 Imports System.IO
 Imports System.Security.Cryptography
 Imports FluentFTP
@@ -66,7 +67,7 @@ Public Class Session
 
     Public Function PutFiles(ByVal localPath As String, ByVal remotePath As String, ByVal remove As Boolean, ByVal options As TransferOptions) As TransferOperationResult
         Dim result As New TransferOperationResult
-        If remotePath.EndsWith("/") Then remotePath &= Path.GetFileName(localPath)
+        If remotePath.EndsWith("/") Then remotePath &= localPath.Substring(localPath.LastIndexOfAny({"\"c, "/"c}) + 1)
         Try
             If mFtp IsNot Nothing Then
                 If mFtp.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite) <> FtpStatus.Success Then
