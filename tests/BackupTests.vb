@@ -24,14 +24,23 @@ Public Class BackupTests
     <Fact>
     Public Sub AiArchivesAndEncryptsTheFoldersFilesAndLogsEachStep()
         SaveSqlSettings()
-        Dim location As String = NewFolder()
+        Dim location As String = Path.Combine(NewFolder(), "shop")
         LogService.logFilename = Path.Combine(location, "cap.log")
-        Dim backup As New Backup(True, New SFTPSettings(), location, DataFolder(location), "")
+        Dim folders As List(Of String) = DataFolder(location)
+        ' A read-only file in a folder outside the location keeps its name and its attributes.
+        Dim outside As String = NewFolder()
+        File.WriteAllText(Path.Combine(outside, "outside.dat"), "outside")
+        File.SetAttributes(Path.Combine(outside, "outside.dat"), FileAttributes.ReadOnly)
+        folders.Add(outside)
+        Dim sftpFolder As String = RemoteFolder(SftpRoot, "archive")
+        Dim backup As New Backup(True, TransferSettings(False, "archive"), location, folders, "")
         Dim progress As New ProgressBar()
         backup.ai(False, progress, location)
 
         Dim backupZip As String = Path.Combine(location, "Backup" & Today & ".zip")
-        Assert.Equal({"items.dat", "sales.dat"}, EntryNames(backupZip))
+        Assert.Equal({"items.dat", "outside.dat", "sales.dat"}, EntryNames(backupZip))
+        Assert.Equal(FileAttributes.ReadOnly, File.GetAttributes(Path.Combine(outside, "outside.dat")) And FileAttributes.ReadOnly)
+        Assert.True(File.Exists(Path.Combine(sftpFolder, "Backup" & Today & ".zip.cap")))
         Assert.Equal(progress.Maximum, progress.Value)
         Dim aes As New EncryptionService()
         aes.EncryptOrDecryptFile(backupZip & ".cap", Path.Combine(location, "decrypted"), aes.CreateKey("<ENCRYPTION_PASSPHRASE>"), aes.CreateIV("<ENCRYPTION_PASSPHRASE>"), EncryptionService.CryptoAction.ActionDecrypt, Nothing)
@@ -39,7 +48,8 @@ Public Class BackupTests
         Assert.NotEqual(File.ReadAllBytes(backupZip), File.ReadAllBytes(backupZip & ".cap"))
         Dim log As String() = File.ReadAllLines(LogService.logFilename)
         Assert.Equal({"Start zipping file at", "Start Creating Archive at", "Start ZipArchive at", "Finish ZipArchive at", "Finish Creating Archive at",
-                      "Finish zipping the file at", "Start encrypting the file at", "Finish encrypting the file at"},
+                      "Finish zipping the file at", "Start encrypting the file at", "Finish encrypting the file at",
+                      "Start uploading the file at", "Finish uploading the file at"},
                      log.Select(Function(line) line.Substring(0, line.IndexOf(" at ") + 3)))
     End Sub
 
@@ -63,12 +73,12 @@ Public Class BackupTests
         Dim saved As DatabaseSettings = SaveSqlSettings()
         Dim onsite As String = NewFolder()
         File.WriteAllText(Path.Combine(saved.DataPath, "BackupSettings.xml"), "<BackupSettings><OnSiteDirectory>" & onsite & "</OnSiteDirectory></BackupSettings>")
-        Dim remote As String = RemoteFolder(SftpRoot, "prune")
+        Dim remote As String = RemoteFolder(SftpRoot, "prune/store1")
         For day As Integer = 1 To 32
             File.WriteAllText(Path.Combine(remote, "Backup202601" & day.ToString("00") & ".zip.cap"), "")
             File.WriteAllText(Path.Combine(onsite, "Backup202601" & day.ToString("00") & ".zip.cap"), "")
         Next
-        Dim backup As New Backup(True, TransferSettings(False, "prune"), New List(Of String), NewFolder(), "")
+        Dim backup As New Backup(True, TransferSettings(False, "prune/store1"), New List(Of String), NewFolder(), "")
         backup.DeleteBackup(False)
         Dim expected As String() = Enumerable.Range(3, 30).Select(Function(day) "Backup202601" & day.ToString("00") & ".zip.cap").ToArray()
         Assert.Equal(expected, Directory.GetFiles(remote).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
@@ -88,8 +98,11 @@ Public Class BackupTests
     Public Sub ZipWritesTheListedFilesIntoOneArchive()
         Dim location As String = NewFolder()
         Dim backup As New Backup(True, New SFTPSettings(), location, DataFolder(location), "")
-        backup.zip("files.zip", location)
+        backup.zip("files.zip", location, "zip-pw")
         Assert.Equal({"items.dat", "sales.dat"}, EntryNames(Path.Combine(location, "files.zip")))
+        Using archive As ZipFile = ZipFile.Read(Path.Combine(location, "files.zip"))
+            Assert.All(archive.Entries, Sub(entry) Assert.True(entry.UsesEncryption))
+        End Using
     End Sub
 
     <Fact>

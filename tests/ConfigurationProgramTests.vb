@@ -21,14 +21,23 @@ Public Class ConfigurationProgramTests
 
     <Fact>
     Public Sub SetServerSavesTheServerAndKeepsTheOtherSettings()
-        Dim saved As DatabaseSettings = SaveSqlSettings()
-        Using windows As New ModalWindows()
+        SaveSqlSettings()
+        Dim saved As DatabaseSettings = Nothing
+        ' The Advanced dialog saves a new database name before Set Server.
+        Using windows As New ModalWindows(Sub(dialog)
+                                              Dim view As frmCAPDataConfiguration = DirectCast(dialog, frmCAPDataConfiguration)
+                                              view.DBName = "CAPSTORE"
+                                              Click(view, "btnSaveSettings_Click")
+                                              saved = DatabaseSettings.GetDatabaseSetting()
+                                          End Sub)
             Dim form As New frmSQLSetup()
+            Click(form, "btnAdvanced_Click")
             form.Server = "OFFICE1\CAPSERVER"
             Click(form, "Button1_Click")
             Assert.Equal("New Database Settings Saved", windows.Texts.Last())
         End Using
         Dim now As DatabaseSettings = DatabaseSettings.GetDatabaseSetting()
+        Assert.Equal("CAPSTORE", saved.DBName)
         Assert.Equal({"OFFICE1\CAPSERVER", saved.DBName, saved.DataPath, saved.Station.ToString(), saved.UserName, saved.Password},
                      {now.Server, now.DBName, now.DataPath, now.Station.ToString(), now.UserName, now.Password})
     End Sub
@@ -50,6 +59,8 @@ Public Class ConfigurationProgramTests
     <Fact>
     Public Sub AdvancedOpensWithTheSixSavedSettings()
         Dim saved As DatabaseSettings = SaveSqlSettings()
+        ' The dialog is made anew, as when the program starts.
+        CAPDataConfiguration.My.MyProject.Forms.frmCAPDataConfiguration = Nothing
         Dim shown As String() = Nothing
         Using windows As New ModalWindows(Sub(dialog)
                                               Dim view As frmCAPDataConfiguration = DirectCast(dialog, frmCAPDataConfiguration)
@@ -74,6 +85,10 @@ Public Class ConfigurationProgramTests
             form.Password = "secret"
             Click(form, "btnSaveSettings_Click")
             Assert.Equal("New Database Settings Saved", windows.Texts.Last())
+            ' A station that is not a number is shown, and nothing is saved.
+            form.txtStation.Text = "abc"
+            Click(form, "btnSaveSettings_Click")
+            Assert.Contains("abc", windows.Texts.Last())
         End Using
         Dim now As DatabaseSettings = DatabaseSettings.GetDatabaseSetting()
         Assert.Equal({"OFFICE2\CAPSERVER", "CAPSTORE", "/srv/cap", "7", "clerk", "secret"},
@@ -116,6 +131,9 @@ Public Class ConfigurationProgramTests
             Click(form, "btnSaveSettings_Click")
             Click(form, "btnFixStation_Click")
             Assert.Equal("Clear Failed", windows.Texts.Last())
+            form.txtStation.Text = ""
+            Click(form, "btnFixStation_Click")
+            Assert.Contains("Integer", windows.Texts.Last())
         End Using
     End Sub
 End Class

@@ -28,7 +28,9 @@ Public Class DomainTests
     <Fact>
     Public Sub ScheduleItemSavesLoadsAndChecksTheRunTime()
         SaveSqlSettings()
-        Assert.False(ScheduleItem.Load("Backup").DaysofWeek.ContainsValue(True))
+        Dim defaults As ScheduleItem = ScheduleItem.Load("Backup")
+        Assert.False(defaults.DaysofWeek.ContainsValue(True))
+        Assert.True(defaults.StartTime < defaults.EndTime)
         Dim item As New ScheduleItem(True)
         item.StartTime = Now.TimeOfDay - TimeSpan.FromHours(2)
         item.EndTime = Now.TimeOfDay + TimeSpan.FromHours(2)

@@ -8,9 +8,10 @@ Public Class RestoreTests
         Public Property Password As String = "" Implements IRestore.Password
     End Class
 
-    Private Shared Function MakeZip(ByVal archiveFile As String, ByVal entryName As String) As String
+    Private Shared Function MakeZip(ByVal archiveFile As String, ByVal entryName As String, Optional ByVal password As String = Nothing) As String
         Using archive As New ZipFile()
             archive.CompressionLevel = Ionic.Zlib.CompressionLevel.None
+            archive.Password = password
             archive.AddEntry(entryName, "content of " & entryName)
             archive.Save(archiveFile)
         End Using
@@ -42,6 +43,10 @@ Public Class RestoreTests
         Assert.Equal("a", File.ReadAllText(Path.Combine(restorePath, "restore", "a.txt")))
         Assert.Equal("c", File.ReadAllText(Path.Combine(restorePath, "restore", "sub", "c.txt")))
         Assert.Equal("content of inner.txt", File.ReadAllText(Path.Combine(restorePath, "inner.txt")))
+        Using windows As New ModalWindows()
+            restore.DoFiles(New List(Of String) From {"restore/missing.txt"})
+            Assert.Contains("550", Assert.Single(windows.Texts))
+        End Using
     End Sub
 
     <Fact>
@@ -55,6 +60,13 @@ Public Class RestoreTests
         Assert.Equal("content of one.txt", File.ReadAllText(Path.Combine(folder, "one.txt")))
         Assert.Equal("content of two.txt", File.ReadAllText(Path.Combine(other, "two.txt")))
         Assert.Equal("content of two.txt", File.ReadAllText(Path.Combine(folder, "two.txt")))
+
+        ' A password-protected archive opens with the given password, else with the restore's own.
+        restore.Unzip(MakeZip(Path.Combine(other, "three.zip"), "three.txt", "zip-pw"), other, "zip-pw")
+        Assert.Equal("content of three.txt", File.ReadAllText(Path.Combine(other, "three.txt")))
+        Dim locked As New Restore(New RestoreInfo With {.RestorePath = folder, .Password = "zip-pw"})
+        locked.RestoreOnsite(New List(Of String) From {MakeZip(Path.Combine(other, "four.zip"), "four.txt", "zip-pw")})
+        Assert.Equal("content of four.txt", File.ReadAllText(Path.Combine(folder, "four.txt")))
     End Sub
 
     <Fact>

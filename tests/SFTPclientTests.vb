@@ -21,6 +21,16 @@ Public Class SFTPclientTests
         Assert.True(New SFTPclient(TransferSettings(True, "")).SFTPDelete("prune", WinSCP.Protocol.Ftp))
         Assert.Equal(30, Directory.GetFiles(ftpRemote).Length)
         Assert.False(File.Exists(Path.Combine(ftpRemote, "Backup20260101.zip.cap")))
+
+        ' A folder the user may not delete in: the failed removal ends the prune.
+        Dim locked As String = Path.Combine(SftpRoot, "locked")
+        If Directory.Exists(locked) Then Directory.Delete(locked, True)
+        Directory.CreateDirectory(locked)
+        For day As Integer = 1 To 31
+            File.WriteAllText(Path.Combine(locked, "Backup202601" & day.ToString("00") & ".zip.cap"), "")
+        Next
+        Assert.False(client.SFTPDelete("locked", WinSCP.Protocol.Sftp))
+        Assert.Equal(31, Directory.GetFiles(locked).Length)
     End Sub
 
     <Fact>
@@ -33,6 +43,12 @@ Public Class SFTPclientTests
         Assert.True(client.Download("/fileinfo/report.txt", target))
         Assert.Equal("report", File.ReadAllText(target.FullName))
         Assert.Throws(Of ApplicationException)(Function() client.Download("/fileinfo/report.txt", New FileInfo(target.FullName)))
+        ' Overwriting a longer file leaves only the downloaded bytes.
+        File.WriteAllText(target.FullName, "an older and longer report")
+        Using windows As New ModalWindows()
+            Assert.True(client.Download(New CAP.Utilities.FTP.FTPfileInfo With {.FullName = "/fileinfo/report.txt"}, target.FullName, True))
+        End Using
+        Assert.Equal("report", File.ReadAllText(target.FullName))
     End Sub
 
     <Fact>

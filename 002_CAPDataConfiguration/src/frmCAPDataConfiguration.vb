@@ -54,8 +54,12 @@ Public Class frmCAPDataConfiguration
     End Property
 
     Private Sub btnSaveSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveSettings.Click
+        Try
         Dim SaveSettings As New SaveDatabaseSettings(Me)
         MsgBox("New Database Settings Saved")
+        Catch ex As InvalidCastException
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Public Property Password As String Implements IDatabaseSettings.Password
@@ -78,7 +82,8 @@ Public Class frmCAPDataConfiguration
 
     Public Property Station As Integer Implements IDatabaseSettings.Station
         Get
-            ' Text converts implicitly to Integer, so empty or non-numeric text throws here.
+            ' Text converts implicitly to Integer, so empty or non-numeric text throws here; Save
+            ' shows that error, which names the text.
             Return txtStation.Text
         End Get
         Set(ByVal value As Integer)
@@ -118,7 +123,8 @@ Public Class frmCAPDataConfiguration
     End Sub
 
     Private Sub btnFixStation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFixStation.Click
-        ' CInt throws on empty or non-numeric text and rounds fractions, so "2.5" becomes 2.
+        ' CInt rounds fractions, so "2.5" becomes 2; empty or non-numeric text is shown as an error.
+        Try
         Dim ClearStation As New ClearStation(CInt(txtStation.Text))
         If ClearStation.success Then
             MsgBox("Station cleared")
@@ -126,6 +132,9 @@ Public Class frmCAPDataConfiguration
             MsgBox("Clear Failed")
 
         End If
+        Catch ex As InvalidCastException
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
    

@@ -75,6 +75,8 @@ Public Class frmSQLSetup
 
     Private Sub btnAdvanced_Click(sender As System.Object, e As System.EventArgs) Handles btnAdvanced.Click
         frmCAPDataConfiguration.ShowDialog()
+        ' The dialog may have saved new settings: this form saves and tests with them from now on.
+        Dim dto As New LoadDatabaseSettings(Me)
     End Sub
 
     Private Sub btnTest_Click(sender As System.Object, e As System.EventArgs) Handles btnTest.Click

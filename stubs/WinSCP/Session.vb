@@ -15,12 +15,21 @@ Public Class RemoteDirectoryInfo
     Public Property Files As New List(Of RemoteFileInfo)
 End Class
 
-Public Class TransferOperationResult
+' An operation's failure is kept in its result, and Check throws it.
+Public Class OperationResultBase
     Public Property Failure As Exception
 
     Public Sub Check()
         If Failure IsNot Nothing Then Throw New Exception(Failure.Message, Failure)
     End Sub
+End Class
+
+Public Class TransferOperationResult
+    Inherits OperationResultBase
+End Class
+
+Public Class RemovalOperationResult
+    Inherits OperationResultBase
 End Class
 
 Public Class Session
@@ -94,20 +103,26 @@ Public Class Session
                 If Directory.Exists(localPath) Then localPath = Path.Combine(localPath, remotePath.Substring(remotePath.LastIndexOf("/") + 1))
                 GetFile(remotePath, localPath)
             End If
-            If remove Then RemoveFiles(remotePath)
+            If remove Then RemoveFiles(remotePath).Check()
         Catch ex As Exception
             result.Failure = ex
         End Try
         Return result
     End Function
 
-    Public Sub RemoveFiles(ByVal path As String)
-        If mFtp IsNot Nothing Then
-            mFtp.DeleteFile(path)
-        Else
-            mSftp.DeleteFile(path)
-        End If
-    End Sub
+    Public Function RemoveFiles(ByVal path As String) As RemovalOperationResult
+        Dim result As New RemovalOperationResult
+        Try
+            If mFtp IsNot Nothing Then
+                mFtp.DeleteFile(path)
+            Else
+                mSftp.DeleteFile(path)
+            End If
+        Catch ex As Exception
+            result.Failure = ex
+        End Try
+        Return result
+    End Function
 
     Private Function IsRemoteDirectory(ByVal path As String) As Boolean
         If mFtp IsNot Nothing Then Return mFtp.DirectoryExists(path)

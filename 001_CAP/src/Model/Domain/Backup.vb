@@ -79,6 +79,7 @@ Namespace Model.Domain
 
 
         Public Sub New(Zip As Boolean, ByVal pIFTPSettings As IFTPSettings, ByVal sLocalDirectory As String, ByVal backupList As List(Of String), password As String)
+            mFTPSettings = pIFTPSettings
             mZip = Zip
             mBackupList = New List(Of String)
             mZipPassword = password
@@ -189,13 +190,16 @@ Namespace Model.Domain
             Dim folder As String = ""
             For Each result As String In folders
                 If Len(result) > 0 Then
-                    If (isFtp) Then
-                        ftps.SFTPDelete(result, Protocol.Ftp)
-                    Else
-                        ftps.SFTPDelete(result, Protocol.Sftp)
-                    End If
+                    folder = folder & "/" & result
                 End If
             Next
+            If Len(folder) > 0 Then
+                    If (isFtp) Then
+                        ftps.SFTPDelete(folder.Substring(1), Protocol.Ftp)
+                    Else
+                        ftps.SFTPDelete(folder.Substring(1), Protocol.Sftp)
+                    End If
+            End If
         End Sub
 
         Public Function CreateArchive(ByVal folder As String, ByVal archiveName As String) As Int32
@@ -218,7 +222,7 @@ Namespace Model.Domain
 
             Using zip As ZipArchive = System.IO.Compression.ZipFile.Open(zipFileName, ZipArchiveMode.Create)
                 For Each s As String In mBackupList
-                    If (Not s.Contains(".zip")) Or (Not s.Contains(".sdf")) Or (Not s.Contains(".ldf")) Or (Not s.Contains(".mdf")) Or (Not s.Contains("Convert9")) Or (Not s.Contains("Convert11")) Then
+                    If (Not s.Contains(".zip")) And (Not s.Contains(".sdf")) And (Not s.Contains(".ldf")) And (Not s.Contains(".mdf")) And (Not s.Contains("Convert9")) And (Not s.Contains("Convert11")) Then
                         Try
                             Dim source As String = System.IO.Path.GetFullPath(s)
                             If (source <> zipFileName) Then
@@ -229,7 +233,7 @@ Namespace Model.Domain
                                     File.SetAttributes(folderFileint + System.IO.Path.GetFileName(s), System.IO.FileAttributes.Normal)
                                     zip.CreateEntryFromFile(folderFileint + System.IO.Path.GetFileName(s), System.IO.Path.GetFileName(s))
                                 Else
-                                    source = source.Substring(path.Length)
+                                    source = If(source.StartsWith(path.TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar), source.Substring(path.Length), System.IO.Path.GetFileName(s))
                                     Console.WriteLine("Adding " + source)
                                     zip.CreateEntryFromFile(s, source)
                                 End If
@@ -255,8 +259,7 @@ Namespace Model.Domain
         Public Function IsFileLocked(ByVal filename As String) As Boolean
             Dim isLocked As Boolean = False
             Try
-                File.SetAttributes(filename, System.IO.FileAttributes.Normal)
-                Dim fs As FileStream = File.Open(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
+                Dim fs As FileStream = File.Open(filename, FileMode.Open, FileAccess.Read, FileShare.None)
                 fs.Close()
             Catch ex As System.IO.IOException
                 isLocked = True
@@ -292,10 +295,12 @@ Namespace Model.Domain
         End Sub
 
         Public Sub zip(ByVal ZipName As String, Optional ByVal location As String = "", Optional ByVal Password As String = "")
-            Dim archive As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(ZipName)
+            Using archive As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(ZipName)
             archive.UseZip64WhenSaving = CType(-1, Zip64Option)
+            If Password = "" Then Password = mZipPassword
+            If Password <> "" Then archive.Password = Password
             For Each item As String In mBackupList
-                If (Not item.Contains(".zip")) Or (Not item.Contains(".sdf")) Or (Not item.Contains(".ldf")) Or (Not item.Contains(".mdf")) Or (Not item.Contains("Convert9")) Or (Not item.Contains("Convert11")) Then
+                If (Not item.Contains(".zip")) And (Not item.Contains(".sdf")) And (Not item.Contains(".ldf")) And (Not item.Contains(".mdf")) And (Not item.Contains("Convert9")) And (Not item.Contains("Convert11")) Then
                     archive.AddFile(item)
                 End If
             Next
@@ -305,6 +310,7 @@ Namespace Model.Domain
             Catch ex As System.Exception
                 MessageBox.Show("Onsite Directory is empty!")
             End Try
+            End Using
 
         End Sub
 
@@ -335,7 +341,7 @@ Namespace Model.Domain
 
             For Each dir As String In backupList
                 If Trim(dir).Length > 0 Then
-                    If ((Not dir.Contains(".zip")) Or (Not dir.Contains(".sdf")) Or (Not dir.Contains(".ldf")) Or (Not dir.Contains(".mdf")) Or (Not dir.Contains("Convert9")) Or (Not dir.Contains("Convert11")) Or (Not dir.Contains("~PVSW~.LOC"))) Then
+                    If ((Not dir.Contains(".zip")) And (Not dir.Contains(".sdf")) And (Not dir.Contains(".ldf")) And (Not dir.Contains(".mdf")) And (Not dir.Contains("Convert9")) And (Not dir.Contains("Convert11")) And (Not dir.Contains("~PVSW~.LOC"))) Then
                         mBackupList.AddRange(Directory.GetFiles(dir, "*.*", SearchOption.TopDirectoryOnly))
                     End If
 

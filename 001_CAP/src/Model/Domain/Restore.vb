@@ -94,17 +94,19 @@ Public Class Restore
         Try
             mFTPClient.Download(psFileName, RestorePath & "\" & psFileName, True)
         Catch ex As System.Net.WebException
-
+            MsgBox(ex.Message)
         End Try
     End Sub
     Public Function Unzip(ByVal ZipName As String, Optional ByVal Password As String = "") As UnzipResponse
         zipList = New List(Of String)
-        Dim srZip As New ZipFile(ZipName)
+        Using srZip As New ZipFile(ZipName)
+        If Password = "" Then Password = ZipPassword
+        srZip.Password = Password
         For Each singleFile As ZipEntry In srZip.Entries
             Try
                 singleFile.Extract(RestorePath, ExtractExistingFileAction.OverwriteSilently)
                 If singleFile.FileName.Contains("sqlbackup/" & CAP.Configuration.DatabaseSettings.GetDatabaseSetting().DBName) Then
-                    Me.zipList.Add(RestorePath & singleFile.FileName)
+                    Me.zipList.Add(RestorePath & "\" & singleFile.FileName)
                 End If
             Catch ex As BadReadException
                 Dim writer As System.IO.StreamWriter = IO.File.AppendText(RestorePath & "\unziperror.log")
@@ -122,16 +124,19 @@ Public Class Restore
                 writer.Close()
             End Try
         Next
+        End Using
         Return UnzipResponse.Success  'just return success until the calling routine checks it.
     End Function
     Public Function Unzip(ByVal ZipName As String, ByVal RestoreToPath As String, Optional ByVal Password As String = "") As UnzipResponse
         zipList = New List(Of String)
-        Dim srZip As New ZipFile(ZipName)
+        Using srZip As New ZipFile(ZipName)
+        If Password = "" Then Password = ZipPassword
+        srZip.Password = Password
         For Each singleFile As ZipEntry In srZip.Entries
             Try
                 singleFile.Extract(RestoreToPath, ExtractExistingFileAction.OverwriteSilently)
                 If singleFile.FileName.Contains("sqlbackup/" & CAP.Configuration.DatabaseSettings.GetDatabaseSetting().DBName) Then
-                    Me.zipList.Add(RestoreToPath & singleFile.FileName)
+                    Me.zipList.Add(RestoreToPath & "\" & singleFile.FileName)
                 End If
             Catch ex As BadReadException
                 Dim writer As System.IO.StreamWriter = IO.File.AppendText(RestoreToPath & "\unziperror.log")
@@ -149,6 +154,7 @@ Public Class Restore
                 writer.Close()
             End Try
         Next
+        End Using
         Return UnzipResponse.Success  'just return success until the calling routine checks it.
     End Function
     Sub RestoreOnsite(ByVal list As List(Of String))

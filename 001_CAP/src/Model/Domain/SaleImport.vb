@@ -9,7 +9,7 @@ Public Class SaleImport
         lstImportLine = New List(Of ImportLine)
         For Each line As String In fileLines
             lineElements = Split(line, ",")
-            If lineElements.Length > 0 Then
+            If Trim(lineElements(0)).Length > 0 Then
                 ID = lineElements(0)
                 If lineElements.Length < 2 OrElse Not Decimal.TryParse(lineElements(1), Qty) Then
                     Qty = 1

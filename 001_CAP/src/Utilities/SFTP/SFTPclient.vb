@@ -125,7 +125,7 @@ Public Class SFTPclient
         Return True
     End Function
     Public Function Download(ByVal [file] As FTPfileInfo, ByVal localFilename As String, Optional ByVal PermitOverwrite As Boolean = False) As Boolean
-        Return Download([file].FullName, localFilename, PermitOverwrite)
+        Return Download([file].FullName, New FileInfo(localFilename), PermitOverwrite)
     End Function
     Public Function Download(ByVal [file] As FTPfileInfo, ByVal localFI As FileInfo, Optional ByVal PermitOverwrite As Boolean = False) As Boolean
         Return Download([file].FullName, localFI, PermitOverwrite)
@@ -153,7 +153,7 @@ Public Class SFTPclient
 
             Using reader As Stream = response.GetResponseStream
 
-                Using fs As FileStream = targetFI.OpenWrite()
+                Using fs As FileStream = targetFI.Create()
                     Try
                         Dim buffer As Byte() = New Byte(2047) {}
                         Dim readCount As Integer
@@ -247,7 +247,7 @@ Public Class SFTPclient
                 Dim files = session.ListDirectory("/" & remotePath).Files.Where(Function([file]) Not [file].IsDirectory).OrderBy(Function([file]) [file].Name)
                 While files.Count > 30
                     Dim oldestfile As RemoteFileInfo = files.ElementAtOrDefault(0)
-                    session.RemoveFiles("/" & remotePath & "/" & oldestfile.Name)
+                    session.RemoveFiles("/" & remotePath & "/" & oldestfile.Name).Check()
                     Dim config As Configuration.BackupSettings = Configuration.BackupSettings.Load()
                     Dim onsiteFilename As String = config.OnSiteDirectory & "\" & oldestfile.Name
                     If IO.File.Exists(onsiteFilename) Then

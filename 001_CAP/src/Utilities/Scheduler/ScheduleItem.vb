@@ -19,7 +19,7 @@ Public Class ScheduleItem
         DaysofWeek.Add("Saturday", True)
         DaysofWeek.Add("Sunday", True)
         StartTime = New TimeSpan(9, 0, 0)
-        EndTime = New TimeSpan(5, 0, 0)
+        EndTime = New TimeSpan(17, 0, 0)
         Interval = New TimeSpan(1, 0, 0)
         TaskName = "CAPReportsUploader"
     End Sub
@@ -37,7 +37,7 @@ Public Class ScheduleItem
         DaysofWeek.Add("Saturday", isBackupDefault)
         DaysofWeek.Add("Sunday", isBackupDefault)
         StartTime = New TimeSpan(9, 0, 0)
-        EndTime = New TimeSpan(5, 0, 0)
+        EndTime = New TimeSpan(17, 0, 0)
         Interval = New TimeSpan(1, 0, 0)
         TaskName = "CAPReportsUploader"
     End Sub
