@@ -33,7 +33,7 @@ Public Class ConfigurationProgramTests
             Dim form As New frmSQLSetup()
             Click(form, "btnAdvanced_Click")
             form.Server = "OFFICE1\CAPSERVER"
-            Click(form, "Button1_Click")
+            Click(form, "btnSetServer_Click")
             Assert.Equal("New Database Settings Saved", windows.Texts.Last())
         End Using
         Dim now As DatabaseSettings = DatabaseSettings.GetDatabaseSetting()
@@ -115,7 +115,7 @@ Public Class ConfigurationProgramTests
         Dim form As frmCAPDataConfiguration = Nothing
         Using windows As New ModalWindows(Sub(dialog) form.fbdDatapath.SelectedPath = chosen)
             form = New frmCAPDataConfiguration()
-            Click(form, "btn_Click")
+            Click(form, "btnBrowseDatapath_Click")
         End Using
         Assert.Equal(chosen, form.Datapath)
     End Sub

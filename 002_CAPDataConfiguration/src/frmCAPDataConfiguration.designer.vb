@@ -36,7 +36,7 @@ Partial Class frmCAPDataConfiguration
         Me.lblPassword = New System.Windows.Forms.Label()
         Me.txtPassword = New System.Windows.Forms.TextBox()
         Me.btnTestConnection = New System.Windows.Forms.Button()
-        Me.btn = New System.Windows.Forms.Button()
+        Me.btnBrowseDatapath = New System.Windows.Forms.Button()
         Me.fbdDatapath = New System.Windows.Forms.FolderBrowserDialog()
         Me.cmbServerName = New System.Windows.Forms.ComboBox()
         Me.btnFixStation = New System.Windows.Forms.Button()
@@ -162,14 +162,14 @@ Partial Class frmCAPDataConfiguration
         Me.btnTestConnection.Text = "Test Connection"
         Me.btnTestConnection.UseVisualStyleBackColor = True
         '
-        'btn
+        'btnBrowseDatapath
         '
-        Me.btn.Location = New System.Drawing.Point(472, 45)
-        Me.btn.Name = "btn"
-        Me.btn.Size = New System.Drawing.Size(30, 26)
-        Me.btn.TabIndex = 16
-        Me.btn.Text = "..."
-        Me.btn.UseVisualStyleBackColor = True
+        Me.btnBrowseDatapath.Location = New System.Drawing.Point(472, 45)
+        Me.btnBrowseDatapath.Name = "btnBrowseDatapath"
+        Me.btnBrowseDatapath.Size = New System.Drawing.Size(30, 26)
+        Me.btnBrowseDatapath.TabIndex = 16
+        Me.btnBrowseDatapath.Text = "..."
+        Me.btnBrowseDatapath.UseVisualStyleBackColor = True
         '
         'fbdDatapath
         '
@@ -200,7 +200,7 @@ Partial Class frmCAPDataConfiguration
         Me.ClientSize = New System.Drawing.Size(514, 263)
         Me.Controls.Add(Me.btnFixStation)
         Me.Controls.Add(Me.cmbServerName)
-        Me.Controls.Add(Me.btn)
+        Me.Controls.Add(Me.btnBrowseDatapath)
         Me.Controls.Add(Me.btnTestConnection)
         Me.Controls.Add(Me.lblPassword)
         Me.Controls.Add(Me.txtPassword)
@@ -236,7 +236,7 @@ Partial Class frmCAPDataConfiguration
     Friend WithEvents lblPassword As System.Windows.Forms.Label
     Friend WithEvents txtPassword As System.Windows.Forms.TextBox
     Friend WithEvents btnTestConnection As System.Windows.Forms.Button
-    Friend WithEvents btn As System.Windows.Forms.Button
+    Friend WithEvents btnBrowseDatapath As System.Windows.Forms.Button
     Friend WithEvents fbdDatapath As System.Windows.Forms.FolderBrowserDialog
     Friend WithEvents cmbServerName As System.Windows.Forms.ComboBox
     Friend WithEvents btnFixStation As System.Windows.Forms.Button

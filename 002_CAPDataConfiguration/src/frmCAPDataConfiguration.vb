@@ -114,7 +114,7 @@ Public Class frmCAPDataConfiguration
         End Set
     End Property
 
-    Private Sub btn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn.Click
+    Private Sub btnBrowseDatapath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowseDatapath.Click
         ' Seeding the dialog with the current path means Cancel writes the same path back
         ' unchanged.
         fbdDatapath.SelectedPath = Datapath

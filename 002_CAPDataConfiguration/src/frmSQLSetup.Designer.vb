@@ -23,7 +23,7 @@ Partial Class frmSQLSetup
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.lblServer = New System.Windows.Forms.Label()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.btnSetServer = New System.Windows.Forms.Button()
         Me.lblServerInstructions = New System.Windows.Forms.Label()
         Me.cmbServerName = New System.Windows.Forms.ComboBox()
         Me.btnAdvanced = New System.Windows.Forms.Button()
@@ -40,15 +40,15 @@ Partial Class frmSQLSetup
         Me.lblServer.TabIndex = 8
         Me.lblServer.Text = "SQL Server"
         '
-        'Button1
+        'btnSetServer
         '
-        Me.Button1.Location = New System.Drawing.Point(552, 19)
-        Me.Button1.Margin = New System.Windows.Forms.Padding(4)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(112, 32)
-        Me.Button1.TabIndex = 9
-        Me.Button1.Text = "Set Server"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.btnSetServer.Location = New System.Drawing.Point(552, 19)
+        Me.btnSetServer.Margin = New System.Windows.Forms.Padding(4)
+        Me.btnSetServer.Name = "btnSetServer"
+        Me.btnSetServer.Size = New System.Drawing.Size(112, 32)
+        Me.btnSetServer.TabIndex = 9
+        Me.btnSetServer.Text = "Set Server"
+        Me.btnSetServer.UseVisualStyleBackColor = True
         '
         'lblServerInstructions
         '
@@ -96,7 +96,7 @@ Partial Class frmSQLSetup
         Me.Controls.Add(Me.btnAdvanced)
         Me.Controls.Add(Me.cmbServerName)
         Me.Controls.Add(Me.lblServerInstructions)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnSetServer)
         Me.Controls.Add(Me.lblServer)
         Me.Font = New System.Drawing.Font("Arial", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.Margin = New System.Windows.Forms.Padding(4)
@@ -108,7 +108,7 @@ Partial Class frmSQLSetup
 
     End Sub
     Friend WithEvents lblServer As System.Windows.Forms.Label
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents btnSetServer As System.Windows.Forms.Button
     Friend WithEvents lblServerInstructions As System.Windows.Forms.Label
     Friend WithEvents cmbServerName As System.Windows.Forms.ComboBox
     Friend WithEvents btnAdvanced As System.Windows.Forms.Button

@@ -63,7 +63,7 @@ Public Class frmSQLSetup
     End Property
     Public Property Station As Integer Implements IDatabaseSettings.Station
     Public Property UserName As String Implements IDatabaseSettings.UserName
-    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
+    Private Sub btnSetServer_Click(sender As System.Object, e As System.EventArgs) Handles btnSetServer.Click
         Dim dto As New SaveDatabaseSettings(Me)
 
         MsgBox("New Database Settings Saved")
