@@ -107,7 +107,6 @@ Namespace Model.Domain
         End Sub
 
         Public Sub FTPUpload(ByVal isFtp As Boolean)
-            Dim ftp As FTPclient = New FTPclient(mFTPSettings)
             Dim ftps As SFTPclient = New SFTPclient(mFTPSettings)
 
             Dim folders() As String = Split(mFTPSettings.Directory, "/")
@@ -118,15 +117,12 @@ Namespace Model.Domain
                 End If
             Next
 
-            Dim fileName As String
             If isFtp Then
                 For Each item As String In mBackupList
-                    fileName = item.Substring(item.LastIndexOf("\") + 1)
                     ftps.Upload(item, folder & "/", Protocol.Ftp)
                 Next
             Else
                 For Each item As String In mBackupList
-                    fileName = item.Substring(item.LastIndexOf("\") + 1)
                     ftps.Upload(item, folder & "/", Protocol.Sftp)
                 Next
             End If
@@ -183,7 +179,6 @@ Namespace Model.Domain
         End Sub
 
         Public Sub DeleteBackup(ByVal isFtp As Boolean)
-            Dim ftp As FTPclient = New FTPclient(mFTPSettings)
             Dim ftps As SFTPclient = New SFTPclient(mFTPSettings)
 
             Dim folders() As String = Split(mFTPSettings.Directory, "/")
@@ -269,7 +264,7 @@ Namespace Model.Domain
         End Function
 
         Private Function Excluded(ByVal [file] As String, ByVal exceptions As List(Of String)) As Boolean
-            Dim LocalfileExcpetions As List(Of String) = exceptions.Where(Function(folder) (folder.StartsWith("\") OrElse folder.StartsWith("/"))).Select(Function(folder) folder).ToList()
+            Dim LocalfileExcpetions As List(Of String) = exceptions.Where(Function(folder) (folder.StartsWith("\") OrElse folder.StartsWith("/"))).ToList()
             If (exceptions.Contains(System.IO.Path.GetExtension([file]))) Then
                 Return True
             Else

@@ -57,9 +57,7 @@ Public Class Restore
     End Sub
 
     Public Function FetchFileList(RemotePath As String) As List(Of String)
-        Dim lstFiles As List(Of String)
-        lstFiles = mFTPClient.ListDirectory("/" & RemotePath)
-        Return lstFiles
+        Return mFTPClient.ListDirectory("/" & RemotePath)
     End Function
     Sub DoFiles(lstFiles As List(Of String))
         Dim tmpList As List(Of String)
@@ -194,7 +192,6 @@ Public Class Restore
         End Try
     End Sub
     Private Sub BackupSQL()
-        Dim db As System.Data.OleDb.OleDbConnection = Data.DBMgr.getDBConnection().getConnection()
         Dim backUp As New Microsoft.SqlServer.Management.Smo.Backup
         Dim servConn As New ServerConnection(CAP.Configuration.DatabaseSettings.GetDatabaseSetting().Server, Configuration.DatabaseSettings.GetDatabaseSetting().UserName, Configuration.DatabaseSettings.GetDatabaseSetting().Password)
         Dim server As New Server(servConn)

@@ -305,8 +305,6 @@ Public Class SFTPclient
     Private Function GetStringResponse(ByVal ftp As FtpWebRequest) As String
         Dim result As String = ""
         Using response As FtpWebResponse = ftp.GetResponse
-            Dim size As Long = response.ContentLength
-
             Using datastream As Stream = response.GetResponseStream
 
                 Using sr As New StreamReader(datastream)
@@ -324,8 +322,6 @@ Public Class SFTPclient
     Private Function GetListStringResponse(ByVal ftp As FtpWebRequest) As List(Of String)
         Dim result As List(Of String) = New List(Of String)
         Using response As FtpWebResponse = ftp.GetResponse
-            Dim size As Long = response.ContentLength
-
             Using datastream As Stream = response.GetResponseStream
 
                 Using sr As New StreamReader(datastream)
