@@ -201,14 +201,14 @@ Namespace Model.Domain
             Dim fileCount As Int32 = 0
             Dim path As String = System.IO.Path.GetFullPath(folder)
             Dim zipFileName As String = System.IO.Path.Combine(path, archiveName)
-            Dim folderFileint As String = ""
+            Dim tempFolder As String = ""
 
             If (File.Exists(zipFileName)) Then
                 File.Delete(zipFileName)
             End If
-            folderFileint = DatabaseSettings.GetDatabaseSetting().DataPath + "\temp\"
-            If (Not System.IO.Directory.Exists(folderFileint)) Then
-                System.IO.Directory.CreateDirectory(folderFileint)
+            tempFolder = DatabaseSettings.GetDatabaseSetting().DataPath + "\temp\"
+            If (Not System.IO.Directory.Exists(tempFolder)) Then
+                System.IO.Directory.CreateDirectory(tempFolder)
             End If
 
             Using logfile As StreamWriter = File.AppendText(LogService.logFilename)
@@ -224,9 +224,9 @@ Namespace Model.Domain
 
 
                                 If IsFileLocked(s) Then
-                                    System.IO.File.Copy(s, folderFileint + System.IO.Path.GetFileName(s), True)
-                                    File.SetAttributes(folderFileint + System.IO.Path.GetFileName(s), System.IO.FileAttributes.Normal)
-                                    zip.CreateEntryFromFile(folderFileint + System.IO.Path.GetFileName(s), System.IO.Path.GetFileName(s))
+                                    System.IO.File.Copy(s, tempFolder + System.IO.Path.GetFileName(s), True)
+                                    File.SetAttributes(tempFolder + System.IO.Path.GetFileName(s), System.IO.FileAttributes.Normal)
+                                    zip.CreateEntryFromFile(tempFolder + System.IO.Path.GetFileName(s), System.IO.Path.GetFileName(s))
                                 Else
                                     source = If(source.StartsWith(path.TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar), source.Substring(path.Length), System.IO.Path.GetFileName(s))
                                     Console.WriteLine("Adding " + source)
@@ -241,7 +241,7 @@ Namespace Model.Domain
                         End Try
                     End If
                 Next
-                System.IO.Directory.Delete(folderFileint, True)
+                System.IO.Directory.Delete(tempFolder, True)
             End Using
             Using logfile As StreamWriter = File.AppendText(LogService.logFilename)
                 LogService.Log("Finish ZipArchive  ", "at " + DateTime.Now, logfile)

@@ -63,8 +63,8 @@ Public Class ScheduleItem
         SaveNode("AutoSchedule/" & TaskName, "EndTime", EndTime.ToString)
         SaveNode("AutoSchedule/" & TaskName, "Interval", Interval.ToString)
         SaveNode("AutoSchedule/" & TaskName, "DaysOfWeek", "")
-        For Each item2 In Me.DaysofWeek
-            SaveNode("AutoSchedule/" & TaskName & "/" & "DaysOfWeek", item2.Key, item2.Value.ToString)
+        For Each day In Me.DaysofWeek
+            SaveNode("AutoSchedule/" & TaskName & "/" & "DaysOfWeek", day.Key, day.Value.ToString)
         Next
 
     End Sub
@@ -112,21 +112,21 @@ Public Class ScheduleItem
 
                 With Load
                     'Check the xml for the start time
-                    Dim valL As String = LoadNode("AutoSchedule/" & psTaskName & "/StartTime")
-                    If Trim(valL).Length > 0 Then
+                    Dim nodeValue As String = LoadNode("AutoSchedule/" & psTaskName & "/StartTime")
+                    If Trim(nodeValue).Length > 0 Then
                         .StartTime = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/StartTime"))
                     End If
 
                     'Check the xml for the End time
-                    valL = LoadNode("AutoSchedule/" & psTaskName & "/EndTime")
-                    If Trim(valL).Length > 0 Then
+                    nodeValue = LoadNode("AutoSchedule/" & psTaskName & "/EndTime")
+                    If Trim(nodeValue).Length > 0 Then
                         .EndTime = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/EndTime"))
                     End If
 
 
                     'Check the xml for the time Interval
-                    valL = LoadNode("AutoSchedule/" & psTaskName & "/Interval")
-                    If Trim(valL).Length > 0 Then
+                    nodeValue = LoadNode("AutoSchedule/" & psTaskName & "/Interval")
+                    If Trim(nodeValue).Length > 0 Then
                         .Interval = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/Interval"))
                     End If
 
