@@ -114,20 +114,20 @@ Public Class ScheduleItem
                     'Check the xml for the start time
                     Dim nodeValue As String = LoadNode("AutoSchedule/" & psTaskName & "/StartTime")
                     If Trim(nodeValue).Length > 0 Then
-                        .StartTime = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/StartTime"))
+                        .StartTime = TimeSpan.Parse(nodeValue)
                     End If
 
                     'Check the xml for the End time
                     nodeValue = LoadNode("AutoSchedule/" & psTaskName & "/EndTime")
                     If Trim(nodeValue).Length > 0 Then
-                        .EndTime = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/EndTime"))
+                        .EndTime = TimeSpan.Parse(nodeValue)
                     End If
 
 
                     'Check the xml for the time Interval
                     nodeValue = LoadNode("AutoSchedule/" & psTaskName & "/Interval")
                     If Trim(nodeValue).Length > 0 Then
-                        .Interval = TimeSpan.Parse(LoadNode("AutoSchedule/" & psTaskName & "/Interval"))
+                        .Interval = TimeSpan.Parse(nodeValue)
                     End If
 
                     'Check the xml for the days of the week
